@@ -117,7 +117,7 @@ Public Class Dorrenia
                 xmlDetails = New XmlDocument
                 xmlDetails.LoadXml(Lines)
             Else
-                Throw New ApplicationException(Creclines & " - ssp_BillCopyDetail4Print")
+                Throw New ApplicationException(Lines & " - ssp_BillCopyDetail4Print")
             End If
 
             Errorcheck = "5"
