@@ -7,7 +7,8 @@ INSERT INTO Stores (StoreCode, StoreName, StoreBrandName, Address1, Address2, Ci
 INSERT INTO TransferOuts VALUES
     (1, 'TO', 45, '2026-12-01', 2, 0, 'Handle glassware with care'),
     (1, 'TO', 46, '2026-12-02', 2, 1, ''),
-    (2, 'TO', 7, '2026-12-03', 3, 0, '');
+    (2, 'TO', 7, '2026-12-03', 3, 0, ''),
+    (1, 'TO', 47, '2026-12-04', 2, 0, '');
 
 INSERT INTO TransferOutLines VALUES
     (1, 'TO', 45, 1, 'P1001', 'Basmati Rice 5kg', 4, 'Bag', 640.5),

@@ -40,9 +40,10 @@ Public Class PrintTests
     End Sub
 
     <Fact>
-    Public Sub UnknownTransactionEndsInTheErrorWithItsStage()
+    Public Sub UnknownTransactionOrOneWithoutLinesEndsInTheErrorWithItsStage()
         Dim text = Print("StoreCode=1&TransactionSeries=TO&TransactionNumber=42&TransactionDate=2026-12-02", 2, "Copy")
         Assert.StartsWith("<TransferOutCopy/> - ssp_BillCopyHeader4Print - ", text)
         Assert.EndsWith(" - 42 - 1 Errorcheck - 4", text)
+        Assert.Equal("<TransferOutDetails /> - ssp_BillCopyDetail4Print Errorcheck - 4", Print("StoreCode=1&TransactionSeries=TO&TransactionNumber=47&TransactionDate=2026-12-04", 2, "Copy"))
     End Sub
 End Class
