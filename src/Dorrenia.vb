@@ -35,7 +35,7 @@ Public Class Dorrenia
 #Region "Local Variables"
         Dim Errorcheck As String
         Dim reportdtls As Collections.Hashtable
-        Dim errormessage As String = ""
+        Dim title As String = ""
 #End Region
         Try
             ' Errorcheck records the last step reached. The catch block appends it to the message
@@ -74,7 +74,7 @@ Public Class Dorrenia
             Dim dr As DataRow
             Dim ctr As Integer
             Dim Lines As String
-            Dim Creclines As String
+            Dim Header As String
             Dim precisionfrStoreInfo As String
 
 #End Region
@@ -92,7 +92,7 @@ Public Class Dorrenia
             reportdtls.Add("FromStore", Print_StoreCode)
             reportdtls.Add("ToSeries", Print_TransactionSeries)
             BillSeries = Print_TransactionSeries & Print_TransactionNumber
-            Creclines = ToPrintHelper.GetTransferOutCopyHeader4Print(Con, reportdtls, precision, precisionfrStoreInfo)
+            Header = ToPrintHelper.GetTransferOutCopyHeader4Print(Con, reportdtls, precision, precisionfrStoreInfo)
             Errorcheck = "3"
             reportdtls = New Collections.Hashtable
             reportdtls.Add("ToDate", Print_TransactionDate)
@@ -104,13 +104,13 @@ Public Class Dorrenia
             Errorcheck = "4"
             ' The helper returns either XML or an error text. If the root tag is missing, that
             ' text goes into the exception with the transaction keys.
-            If Creclines.Contains("<TransferOutCopy>") Then
+            If Header.Contains("<TransferOutCopy>") Then
                 xmlVouchers = New XmlDocument
-                xmlVouchers.LoadXml(Creclines)
+                xmlVouchers.LoadXml(Header)
             Else
                 ' The header XML must have a TransferOut node under TransferOutCopy, because
                 ' xmlvoucher is read later without a null check.
-                Throw New ApplicationException(Creclines & " - ssp_BillCopyHeader4Print - " & Print_TransactionDate & " - " & Print_TransactionNumber & " - " & Print_StoreCode)
+                Throw New ApplicationException(Header & " - ssp_BillCopyHeader4Print - " & Print_TransactionDate & " - " & Print_TransactionNumber & " - " & Print_StoreCode)
             End If
             If Lines.Contains("<TransferOutDetails>") Then
 
@@ -161,19 +161,19 @@ Public Class Dorrenia
             ' error.
             If Print_Type.ToLower.Contains("copy") Then
                 If CDbl(xmlvoucher.Attributes("TransactionValidity").Value) = 0 Then
-                    errormessage = "TransferOut Copy"
+                    title = "TransferOut Copy"
                 Else
-                    errormessage = "TransferOut Copy Cancelled"
+                    title = "TransferOut Copy Cancelled"
                 End If
             Else
                 If CDbl(xmlvoucher.Attributes("TransactionValidity").Value) = 0 Then
-                    errormessage = "TransferOut"
+                    title = "TransferOut"
                 Else
-                    errormessage = "TransferOut Cancelled"
+                    title = "TransferOut Cancelled"
                 End If
             End If
-            If errormessage <> "" Then
-                RptTOCopy.HeaderMsg.Text = errormessage
+            If title <> "" Then
+                RptTOCopy.HeaderMsg.Text = title
             Else
                 RptTOCopy.HeaderMsg.Text = "TransferOut Copy"
             End If
