@@ -217,7 +217,7 @@ Public Class Dorrenia
             Errorcheck = "10"
             ' A receiving store code of 0 skips this whole block. The customer name and address
             ' cells then keep their designer defaults.
-            If Val(Print_ToStoreCode) <> 0 Then
+            If Print_ToStoreCode <> 0 Then
                 storexmlData = Helper.GetResult4StoredProcedure("ssp_GetStoreDetails4PrintOut", Print_ToStoreCode)
                 If storexmlData.Contains("<StoreDetails>") Then
                     Xmlstoredata = New XmlDocument
@@ -231,7 +231,7 @@ Public Class Dorrenia
                 xmlstore = Xmlstoredata.SelectSingleNode("//StoreDetails/Store")
                 CityName = xmlstore.Attributes("CityName").Value
             End If
-            If Val(Print_ToStoreCode) <> 0 Then
+            If Print_ToStoreCode <> 0 Then
                 If xmlstore.Attributes("StoreBrandName").Value <> "" Then
                     tostoreName = xmlstore.Attributes("StoreBrandName").Value
                 Else
@@ -293,7 +293,7 @@ Public Class Dorrenia
             ' BillSeries is the series text joined directly to the number. For example, series
             ' "TO" and number 45 print as "TO45".
             RptTOCopy.CellDCNo.Text = BillSeries
-            RptTOCopy.CellDate.Text = CStr(xmlvoucher.Attributes("TransferOutDate").Value)
+            RptTOCopy.CellDate.Text = xmlvoucher.Attributes("TransferOutDate").Value
 
             RptTOCopy.DataSource = ds
             RptTOCopy.DataMember = "Products"
@@ -315,8 +315,8 @@ Public Class Dorrenia
             ' A store-specific terms file, named by the store code, takes priority over the shared
             ' Terms.rtf. If neither file exists, no terms are loaded. MapPath needs
             ' HttpContext.Current, so this runs only inside an ASP.NET request.
-            If File.Exists(HttpContext.Current.Request.MapPath("/shopaid/billpages/internalbills/" & CStr(Print_StoreCode) & ".rtf")) Then
-                RptTOCopy.XrRTFTerms.LoadFile(HttpContext.Current.Request.MapPath("/shopaid/billpages/internalbills/" & CStr(Print_StoreCode) & ".rtf"))
+            If File.Exists(HttpContext.Current.Request.MapPath("/shopaid/billpages/internalbills/" & Print_StoreCode & ".rtf")) Then
+                RptTOCopy.XrRTFTerms.LoadFile(HttpContext.Current.Request.MapPath("/shopaid/billpages/internalbills/" & Print_StoreCode & ".rtf"))
             ElseIf File.Exists(HttpContext.Current.Request.MapPath("/shopaid/billpages/internalbills/Terms.rtf")) Then
                 RptTOCopy.XrRTFTerms.LoadFile(HttpContext.Current.Request.MapPath("/shopaid/billpages/internalbills/Terms.rtf"))
             End If
