@@ -51,7 +51,6 @@ Public Class Dorrenia
 #Region "declare Variables"
 
             Dim precision As String
-            Dim currentStoreCode As Integer
             Dim Store As Store
             Dim RptTOCopy As XRptDorrenia
             Dim DS As DataSet
@@ -68,8 +67,6 @@ Public Class Dorrenia
             Dim Xmlstoredata As XmlDocument
             Dim xmlstore As XmlNode
             Dim CustomerAddress As StringBuilder
-            Dim cellitmAmt As String
-            Dim slNo As String
             Dim totaled As Double
             Dim dr As DataRow
             Dim ctr As Integer
@@ -82,7 +79,6 @@ Public Class Dorrenia
             precision = Helper.GetPrecision4FormatFnc(Store.Precision)
             precisionfrStoreInfo = Helper.GetPrecision4XtraReportQty(Con, False, Print_StoreCode, False, Nothing, False, Nothing)
             BillSeries = Print_TransactionSeries & Print_TransactionNumber
-            currentStoreCode = Print_StoreCode
             StoreAddress = New StringBuilder
             CustomerAddress = New StringBuilder
             reportdtls = New Collections.Hashtable
@@ -91,7 +87,6 @@ Public Class Dorrenia
             reportdtls.Add("ToStore", Print_ToStoreCode)
             reportdtls.Add("FromStore", Print_StoreCode)
             reportdtls.Add("ToSeries", Print_TransactionSeries)
-            BillSeries = Print_TransactionSeries & Print_TransactionNumber
             Header = ToPrintHelper.GetTransferOutCopyHeader4Print(Con, reportdtls, precision, precisionfrStoreInfo)
             Errorcheck = "3"
             reportdtls = New Collections.Hashtable
@@ -272,8 +267,6 @@ Public Class Dorrenia
                 RptTOCopy.cellCusAddress.Text = CustomerAddress.ToString
             End If
 
-            cellitmAmt = ""
-            slNo = ""
             Errorcheck = "12"
 
             ' The count is taken before any blank rows are added, so celltotItems shows only the
