@@ -62,7 +62,7 @@ Namespace UI
             Dim writer As New StreamWriter(stream)
             For Each band In Bands
                 If TypeOf band Is DetailBand Then
-                    Dim columns = band.Controls.SelectMany(Function(c) c.DataBindings).Select(Function(m) m.Substring(m.LastIndexOf("."c) + 1))
+                    Dim columns = band.Controls.SelectMany(Function(c) c.DataBindings).Select(Function(m) m.Substring(m.LastIndexOf("."c) + 1)).ToArray()
                     For Each row As DataRow In CType(DataSource, DataSet).Tables(DataMember).Rows
                         writer.WriteLine(String.Join(" | ", columns.Select(Function(c) row(c).ToString)))
                     Next
